@@ -1,0 +1,33 @@
+/* Stand-in for Windows' Gdi32.dll, built as libGdi32.so so that Mono finds it for the
+ * DllImport("Gdi32.dll") in src/Form1.vb. It holds the one member that Form1 calls,
+ * CreateRoundRectRgn, built on libgdiplus's flat GDI+ calls. The handle it returns is a
+ * libgdiplus region (GpRegion*), which is what Mono's Region.FromHrgn takes. */
+
+typedef void GpPath;
+typedef void GpRegion;
+
+int GdipCreatePath(int fillMode, GpPath **path);
+int GdipAddPathArcI(GpPath *path, int x, int y, int width, int height, float startAngle, float sweepAngle);
+int GdipClosePathFigure(GpPath *path);
+int GdipDeletePath(GpPath *path);
+int GdipCreateRegionPath(GpPath *path, GpRegion **region);
+
+/* The rectangle from (left, top) to (right, bottom), right and bottom edges left out, with
+ * each corner rounded by an ellipse of widthEllipse by heightEllipse. Returns 0 on failure. */
+void *CreateRoundRectRgn(int left, int top, int right, int bottom, int widthEllipse, int heightEllipse)
+{
+    GpPath *path = 0;
+    GpRegion *region = 0;
+    int w = widthEllipse, h = heightEllipse;
+    if (GdipCreatePath(0, &path) != 0)
+        return 0;
+    GdipAddPathArcI(path, left, top, w, h, 180, 90);
+    GdipAddPathArcI(path, right - w, top, w, h, 270, 90);
+    GdipAddPathArcI(path, right - w, bottom - h, w, h, 0, 90);
+    GdipAddPathArcI(path, left, bottom - h, w, h, 90, 90);
+    GdipClosePathFigure(path);
+    if (GdipCreateRegionPath(path, &region) != 0)
+        region = 0;
+    GdipDeletePath(path);
+    return region;
+}
