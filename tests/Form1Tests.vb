@@ -18,10 +18,24 @@ Public Class Form1Tests
         End Try
     End Function
 
-    ' The program shows Form1 at start; buttons take clicks only once it is shown.
-    Private Shared Function Open() As Form1
+    ' The text of the last message box that the form of a test raised.
+    Private shown As String
+
+    ' The program shows Form1 at start; buttons take clicks only once it is shown. A message box
+    ' is modal, so a timer that ticks inside its loop reads the text that Mono's message box form
+    ' keeps and closes it: a job that ends in a message fails its test instead of hanging it.
+    Private Function Open() As Form1
         Dim f As New Form1()
         f.Show()
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each box In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot f).ToList()
+                                   shown = box.GetType().GetField("msgbox_text", Flags).GetValue(box)
+                                   box.Close()
+                               Next
+                           End Sub
+        AddHandler f.Disposed, Sub() t.Dispose()
+        t.Start()
         Return f
     End Function
 
@@ -80,20 +94,8 @@ Public Class Form1Tests
     <Fact>
     Public Sub ApplyRejectsTextItCannotRead()
         Using f = Open()
-            Dim shown As String = Nothing
-            ' The message box is modal; this timer ticks inside its loop, reads the text that Mono's
-            ' message box form keeps, and closes it.
-            Dim t As New Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each box In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot f).ToList()
-                                       shown = box.GetType().GetField("msgbox_text", Flags).GetValue(box)
-                                       box.Close()
-                                   Next
-                               End Sub
-            t.Start()
             Field(f, "txtHexInput").Text = "#12345G"
             Field(f, "btnGenerate").PerformClick()
-            t.Stop()
             Assert.Equal("Invalid hex color.", shown)
             Assert.Equal("#567CE6", Field(f, "lblHex").Text)
             Assert.Empty(CardHexes(f))
