@@ -18,13 +18,12 @@ void *CreateRoundRectRgn(int left, int top, int right, int bottom, int widthElli
 {
     GpPath *path = 0;
     GpRegion *region = 0;
-    int w = widthEllipse, h = heightEllipse;
     if (GdipCreatePath(0, &path) != 0)
         return 0;
-    GdipAddPathArcI(path, left, top, w, h, 180, 90);
-    GdipAddPathArcI(path, right - w, top, w, h, 270, 90);
-    GdipAddPathArcI(path, right - w, bottom - h, w, h, 0, 90);
-    GdipAddPathArcI(path, left, bottom - h, w, h, 90, 90);
+    GdipAddPathArcI(path, left, top, widthEllipse, heightEllipse, 180, 90);
+    GdipAddPathArcI(path, right - widthEllipse, top, widthEllipse, heightEllipse, 270, 90);
+    GdipAddPathArcI(path, right - widthEllipse, bottom - heightEllipse, widthEllipse, heightEllipse, 0, 90);
+    GdipAddPathArcI(path, left, bottom - heightEllipse, widthEllipse, heightEllipse, 90, 90);
     GdipClosePathFigure(path);
     if (GdipCreateRegionPath(path, &region) != 0)
         region = 0;
