@@ -220,6 +220,13 @@ Public Class Form1
     End Sub
 
     Private Sub GeneratePalette(sender As Object, e As EventArgs)
+        ' Clear does not dispose the old cards. Disposing a card disposes its children, but not
+        ' the fonts that its labels were given, so those are disposed after it.
+        For Each card In pnlPalette.Controls.Cast(Of Control).ToList()
+            Dim fonts = card.Controls.OfType(Of Label).Select(Function(l) l.Font).ToList()
+            card.Dispose()
+            fonts.ForEach(Sub(font) font.Dispose())
+        Next
         pnlPalette.Controls.Clear()
         Dim colors = GetHarmonyColors(CurrentColor, cmbHarmony.SelectedItem.ToString())
         For Each ell In colors
@@ -227,7 +234,10 @@ Public Class Form1
             ' CreateRoundRectRgn leaves out the right and bottom edges, so the region is one pixel
             ' larger than the 140 by 220 card to cover it fully. The corners use a 12 by 12
             ' ellipse.
-            card.Region = Region.FromHrgn(CreateRoundRectRgn(0, 0, 141, 221, 12, 12))
+            ' Region.FromHrgn copies the native region, so its handle is deleted here.
+            Dim hRgn = CreateRoundRectRgn(0, 0, 141, 221, 12, 12)
+            card.Region = Region.FromHrgn(hRgn)
+            DeleteObject(hRgn)
             Dim pnlTop As New Panel With {.Size = New Size(140, 100), .Location = New Point(0, 0), .BackColor = ell}
             card.Controls.Add(pnlTop)
             Dim hex = $"#{ell.R:X2}{ell.G:X2}{ell.B:X2}"
@@ -559,5 +569,9 @@ Public Class Form1
 
     <Runtime.InteropServices.DllImport("Gdi32.dll")>
     Private Shared Function CreateRoundRectRgn(nLeftRect As Integer, nTopRect As Integer, nRightRect As Integer, nBottomRect As Integer, nWidthEllipse As Integer, nHeightEllipse As Integer) As IntPtr
+    End Function
+
+    <Runtime.InteropServices.DllImport("Gdi32.dll")>
+    Private Shared Function DeleteObject(hObject As IntPtr) As Boolean
     End Function
 End Class

@@ -65,6 +65,12 @@ Public Class Form1Tests
         Using f = Open()
             Field(f, "cmbHarmony").SelectedItem = "Triadic"
             Assert.Equal({"#567CE6", "#E6567C", "#7CE656"}, CardHexes(f))
+            ' A rebuild disposes the old cards and the fonts of their labels.
+            Dim oldCard = CType(Field(f, "pnlPalette"), Control).Controls(0)
+            Dim oldFont = oldCard.Controls(1).Font
+            Field(f, "cmbHarmony").SelectedItem = "Square"
+            Assert.True(oldCard.IsDisposed)
+            Assert.ThrowsAny(Of Exception)(Sub() oldFont.GetHeight())
         End Using
     End Sub
 

@@ -1,7 +1,8 @@
 /* Stand-in for Windows' Gdi32.dll, built as libGdi32.so so that Mono finds it for the
- * DllImport("Gdi32.dll") in src/Form1.vb. It holds the one member that Form1 calls,
- * CreateRoundRectRgn, built on libgdiplus's flat GDI+ calls. The handle it returns is a
- * libgdiplus region (GpRegion*), which is what Mono's Region.FromHrgn takes. */
+ * DllImport("Gdi32.dll") in src/Form1.vb. It holds the two members that Form1 calls,
+ * CreateRoundRectRgn and DeleteObject, built on libgdiplus's flat GDI+ calls. The handle
+ * CreateRoundRectRgn returns is a libgdiplus region (GpRegion*), which is what Mono's
+ * Region.FromHrgn takes and copies. */
 
 typedef void GpPath;
 typedef void GpRegion;
@@ -11,6 +12,7 @@ int GdipAddPathArcI(GpPath *path, int x, int y, int width, int height, float sta
 int GdipClosePathFigure(GpPath *path);
 int GdipDeletePath(GpPath *path);
 int GdipCreateRegionPath(GpPath *path, GpRegion **region);
+int GdipDeleteRegion(GpRegion *region);
 
 /* The rectangle from (left, top) to (right, bottom), right and bottom edges left out, with
  * each corner rounded by an ellipse of widthEllipse by heightEllipse. Returns 0 on failure. */
@@ -29,4 +31,10 @@ void *CreateRoundRectRgn(int left, int top, int right, int bottom, int widthElli
         region = 0;
     GdipDeletePath(path);
     return region;
+}
+
+/* Deletes a region made by CreateRoundRectRgn. Returns nonzero on success. */
+int DeleteObject(void *handle)
+{
+    return GdipDeleteRegion(handle) == 0;
 }
