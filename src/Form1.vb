@@ -229,7 +229,7 @@ Public Class Form1
         Next
         pnlPalette.Controls.Clear()
         Dim colors = GetHarmonyColors(CurrentColor, cmbHarmony.SelectedItem.ToString())
-        For Each ell In colors
+        For Each swatch In colors
             Dim card As New Panel With {.Size = New Size(140, 220), .Margin = New Padding(12), .BackColor = Color.White, .Cursor = Cursors.Hand}
             ' CreateRoundRectRgn leaves out the right and bottom edges, so the region is one pixel
             ' larger than the 140 by 220 card to cover it fully. The corners use a 12 by 12
@@ -238,33 +238,33 @@ Public Class Form1
             Dim hRgn = CreateRoundRectRgn(0, 0, 141, 221, 12, 12)
             card.Region = Region.FromHrgn(hRgn)
             DeleteObject(hRgn)
-            Dim pnlTop As New Panel With {.Size = New Size(140, 100), .Location = New Point(0, 0), .BackColor = ell}
+            Dim pnlTop As New Panel With {.Size = New Size(140, 100), .Location = New Point(0, 0), .BackColor = swatch}
             card.Controls.Add(pnlTop)
-            Dim hex = $"#{ell.R:X2}{ell.G:X2}{ell.B:X2}"
+            Dim hex = $"#{swatch.R:X2}{swatch.G:X2}{swatch.B:X2}"
             Dim lblH As New Label With {.Text = hex, .Location = New Point(10, 110), .AutoSize = True, .Font = New Font("Consolas", 10, FontStyle.Bold), .ForeColor = Color.FromArgb(50, 50, 50)}
             card.Controls.Add(lblH)
-            Dim lblRGB As New Label With {.Text = "RGB (" & $"{ell.R}, {ell.G}, {ell.B}" & ")", .Location = New Point(10, 132), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
+            Dim lblRGB As New Label With {.Text = "RGB (" & $"{swatch.R}, {swatch.G}, {swatch.B}" & ")", .Location = New Point(10, 132), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
             card.Controls.Add(lblRGB)
-            Dim hsvValue = RGBtoHSV(ell)
+            Dim hsvValue = RGBtoHSV(swatch)
             Dim lblHSV As New Label With {.Text = "HSV (" & $"{CInt(hsvValue.H)}, {CInt(100 * hsvValue.S)}, {CInt(100 * hsvValue.V)}" & ")", .Location = New Point(10, 154), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
             card.Controls.Add(lblHSV)
-            Dim lblKnown As New Label With {.Text = GetNearestKnownColor(ell), .Location = New Point(10, 176), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
+            Dim lblKnown As New Label With {.Text = GetNearestKnownColor(swatch), .Location = New Point(10, 176), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
             card.Controls.Add(lblKnown)
             ' Clicks on child controls do not reach the parent, so the colour strip gets its own
             ' handler below. Clicking a text label selects nothing.
             AddHandler card.Click, Sub(s, ev)
-                                       ' ell is a fresh variable on each iteration, so every
+                                       ' swatch is a fresh variable on each iteration, so every
                                        ' handler keeps its own card's colour.
-                                       CurrentColor = ell
-                                       UpdateColorUI(ell)
+                                       CurrentColor = swatch
+                                       UpdateColorUI(swatch)
                                        ' This rebuilds the palette around the clicked colour.
                                        ' Rules that draw from rnd give different swatches each
                                        ' time.
                                        GeneratePalette(Nothing, Nothing)
                                    End Sub
             AddHandler pnlTop.Click, Sub(s, ev)
-                                         CurrentColor = ell
-                                         UpdateColorUI(ell)
+                                         CurrentColor = swatch
+                                         UpdateColorUI(swatch)
                                          GeneratePalette(Nothing, Nothing)
                                      End Sub
             pnlPalette.Controls.Add(card)
