@@ -75,8 +75,8 @@ Public Class Form1
         AddHandler trkB.ValueChanged, AddressOf TrackBars_ValueChanged
         y += 75
 
-        Dim lblHex2 As New Label With {.Text = "Hex Color", .Location = New Point(20, y), .AutoSize = True, .ForeColor = Color.Gray}
-        pnlLeft.Controls.Add(lblHex2)
+        Dim lblHexColor As New Label With {.Text = "Hex Color", .Location = New Point(20, y), .AutoSize = True, .ForeColor = Color.Gray}
+        pnlLeft.Controls.Add(lblHexColor)
         y += 22
         txtHexInput = New TextBox With {.Text = "#567CE6", .Location = New Point(20, y), .Width = 190, .BorderStyle = BorderStyle.FixedSingle, .Font = New Font("Consolas", 10)}
         pnlLeft.Controls.Add(txtHexInput)
@@ -241,8 +241,8 @@ Public Class Form1
             Dim pnlTop As New Panel With {.Size = New Size(140, 100), .Location = New Point(0, 0), .BackColor = swatch}
             card.Controls.Add(pnlTop)
             Dim hex = $"#{swatch.R:X2}{swatch.G:X2}{swatch.B:X2}"
-            Dim lblH As New Label With {.Text = hex, .Location = New Point(10, 110), .AutoSize = True, .Font = New Font("Consolas", 10, FontStyle.Bold), .ForeColor = Color.FromArgb(50, 50, 50)}
-            card.Controls.Add(lblH)
+            Dim lblHex As New Label With {.Text = hex, .Location = New Point(10, 110), .AutoSize = True, .Font = New Font("Consolas", 10, FontStyle.Bold), .ForeColor = Color.FromArgb(50, 50, 50)}
+            card.Controls.Add(lblHex)
             Dim lblRGB As New Label With {.Text = "RGB (" & $"{swatch.R}, {swatch.G}, {swatch.B}" & ")", .Location = New Point(10, 132), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
             card.Controls.Add(lblRGB)
             Dim hsvValue = RGBtoHSV(swatch)
