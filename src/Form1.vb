@@ -211,7 +211,7 @@ Public Class Form1
         lblRGB.Text = $"RGB({c.R}, {c.G}, {c.B})"
         Dim hsvValue = RGBtoHSV(c)
         ' Hue is shown in degrees, saturation and value as rounded percentages.
-        lblHSV.Text = "HSV (" & $"{CInt(hsvValue.H)}, {CInt(100 * hsvValue.S)}, {CInt(100 * hsvValue.V)}" & ")"
+        lblHSV.Text = $"HSV ({CInt(hsvValue.H)}, {CInt(100 * hsvValue.S)}, {CInt(100 * hsvValue.V)})"
         lblKnownColor.Text = GetNearestKnownColor(c)
         ' This writes the normalised form back, so shorthand or lower-case input is replaced after
         ' Apply.
@@ -243,10 +243,10 @@ Public Class Form1
             Dim hex = $"#{swatch.R:X2}{swatch.G:X2}{swatch.B:X2}"
             Dim lblHex As New Label With {.Text = hex, .Location = New Point(10, 110), .AutoSize = True, .Font = New Font("Consolas", 10, FontStyle.Bold), .ForeColor = Color.FromArgb(50, 50, 50)}
             card.Controls.Add(lblHex)
-            Dim lblRGB As New Label With {.Text = "RGB (" & $"{swatch.R}, {swatch.G}, {swatch.B}" & ")", .Location = New Point(10, 132), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
+            Dim lblRGB As New Label With {.Text = $"RGB ({swatch.R}, {swatch.G}, {swatch.B})", .Location = New Point(10, 132), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
             card.Controls.Add(lblRGB)
             Dim hsvValue = RGBtoHSV(swatch)
-            Dim lblHSV As New Label With {.Text = "HSV (" & $"{CInt(hsvValue.H)}, {CInt(100 * hsvValue.S)}, {CInt(100 * hsvValue.V)}" & ")", .Location = New Point(10, 154), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
+            Dim lblHSV As New Label With {.Text = $"HSV ({CInt(hsvValue.H)}, {CInt(100 * hsvValue.S)}, {CInt(100 * hsvValue.V)})", .Location = New Point(10, 154), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
             card.Controls.Add(lblHSV)
             Dim lblKnown As New Label With {.Text = GetNearestKnownColor(swatch), .Location = New Point(10, 176), .AutoSize = True, .Font = New Font("Segoe UI", 8), .ForeColor = Color.Gray}
             card.Controls.Add(lblKnown)
